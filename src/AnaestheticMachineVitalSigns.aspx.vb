@@ -85,7 +85,7 @@ Public Class EMR_AnaestheticMachineVitalSigns
                     _FileData = _FileData.Replace("[Relation]", Server.HtmlEncode(dtPatient.Rows(0)("KinRelation").ToString()))
                 End If
                 _FileData = _FileData.Replace("[SourceOfInromation]", Server.HtmlEncode(dtPatient.Rows(0)("SourceOfInformation").ToString()))
-                _FileData = _FileData.Replace("[RegDate]", IIf(IsDBNull(dtPatient.Rows(0)("PTD_DATE")), "", CDate(dtPatient.Rows(0)("PTD_DATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)))
+                _FileData = _FileData.Replace("[RegDate]", If(IsDBNull(dtPatient.Rows(0)("PTD_DATE")), "", CDate(dtPatient.Rows(0)("PTD_DATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)))
                 _FileData = _FileData.Replace("[PrintDate]", Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
                 _FileData = _FileData.Replace("[UserName]", Server.HtmlEncode(StrConv(CStr(Session("UserName")), VbStrConv.ProperCase)))
             End If

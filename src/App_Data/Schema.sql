@@ -1,0 +1,16 @@
+-- The tables that the vital-signs page reads (PostgreSQL); applied by start.sh.
+CREATE TABLE IF NOT EXISTS Patients (
+    PT_NO varchar PRIMARY KEY, PTC_TITLE varchar, PTC_PTNAME varchar, PTC_LOADD1 varchar, PTC_LOADD2 varchar,
+    PTC_LOADD3 varchar, PTC_LOADD4 varchar, PTC_SEX varchar, PTD_DOB date, PTC_LOPHONE varchar, PTC_EMAIL varchar,
+    PTC_MOBILE varchar, Occupation varchar, MarritalStatus varchar, Religion varchar, PTC_Nationality varchar,
+    NextOfKin varchar, KinRelation varchar, SourceOfInformation varchar, PTD_DATE date);
+
+CREATE TABLE IF NOT EXISTS Doctors (
+    DoCode varchar PRIMARY KEY, DocName varchar, DocQualification varchar, Speciality varchar, DepartmentName varchar);
+
+CREATE TABLE IF NOT EXISTS HospitalSettings (HospitalName varchar, HospitalAddress varchar, DefaultUnitOfTemp varchar);
+INSERT INTO HospitalSettings SELECT 'General Hospital', 'Main Road', 'C' WHERE NOT EXISTS (SELECT 1 FROM HospitalSettings);
+
+CREATE TABLE IF NOT EXISTS AnaesMachineVitalSigns (
+    IpNo varchar NOT NULL, VitalsReadDate timestamp NOT NULL, SBP int, DBP int, Pulse int, SPO2 int, Temperature numeric(4, 1), Bis int);
+CREATE INDEX IF NOT EXISTS AnaesMachineVitalSigns_IpNo ON AnaesMachineVitalSigns (IpNo, VitalsReadDate);
