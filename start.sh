@@ -24,7 +24,7 @@ cd "$root"
 PGOPTIONS="-c client_min_messages=warning" psql -q -v ON_ERROR_STOP=1 "postgresql://emr:emr@localhost/emr" -f src/App_Data/Schema.sql
 
 mkdir -p .run
-[ -f .run/nginx.pid ] && nginx -c "$root/.run/nginx.conf" -s stop 2>/dev/null || true
+pkill -f '/.run/nginx.conf' || true
 pkill -f fastcgi-mono-server4 || true
 sleep 1
 cat > .run/nginx.conf <<CONF
