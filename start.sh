@@ -13,6 +13,12 @@ if [ -n "$missing" ]; then
     DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $missing >/dev/null
 fi
 dotnet build src/App.vbproj -nologo -v q
+npm ci --no-audit --no-fund --loglevel=error
+mkdir -p src/Theme1 src/CSS src/Scripts/FusionCharts
+cp node_modules/jquery/dist/jquery.min.js src/Theme1/Base.js
+cp node_modules/jquery-datetimepicker/build/jquery.datetimepicker.full.min.js src/Scripts/jquery.datetimepicker.js
+cp node_modules/jquery-datetimepicker/build/jquery.datetimepicker.min.css src/CSS/jquery.datetimepicker.css
+cp node_modules/fusioncharts/fusioncharts{,.charts,.widgets}.js src/Scripts/FusionCharts/
 
 pg_ctlcluster 15 main start 2>/dev/null || true
 cd /tmp

@@ -18,6 +18,9 @@
     <script type="text/javascript" src="../Scripts/Async/StateChangeOperationTypes.js"></script>
     <script src="../Scripts/jquery.datetimepicker.js" type="text/javascript"></script>
     <link href="../CSS/jquery.datetimepicker.css" rel="stylesheet" type="text/css" />
+    <script src="../Scripts/FusionCharts/fusioncharts.js" type="text/javascript"></script>
+    <script src="../Scripts/FusionCharts/fusioncharts.charts.js" type="text/javascript"></script>
+    <script src="../Scripts/FusionCharts/fusioncharts.widgets.js" type="text/javascript"></script>
     <script type="text/javascript" src="../EMR_Data/AnaesePreAnalysisChart.js"></script>
     <script type="text/javascript" src="../EMR_Data/Common.js"></script>
     <script type="text/javascript" src="../EMR_Data/Intraoperative.js"></script>
@@ -84,7 +87,7 @@
                 var ioarr = GetIntraoperativeAnaestheticMachineFlowsheetList(RegId, EncId);
                 if (ioarr instanceof Array) {
                     var io = ioarr[ioarr.Count - 1];
-                    ioId = io.Id;
+                    ioId = io?.Id;
                     AnaestheticmachineArr = ioarr;
                     if (AnaestheticmachineArr.Count == 0) {
                         AnaestheticmachineArr = new Array();

@@ -10,12 +10,12 @@ Imports Xunit
 
 ' Speaks HTTP to the site that start.sh serves; each test seeds its own rows under an IpNo of its own.
 Public Class VitalSignsTests
-    Private Const Site As String = "http://127.0.0.1:8080/AnaestheticMachineVitalSigns.aspx"
+    Friend Const Site As String = "http://127.0.0.1:8080/AnaestheticMachineVitalSigns.aspx"
     Private Const Db As String = "Host=localhost;Database=emr;Username=emr;Password=emr"
     Private Shared ReadOnly Http As New HttpClient
-    Private Shared ReadOnly Now As DateTime = DateTime.Now
+    Friend Shared ReadOnly Now As DateTime = DateTime.Now
 
-    Private Shared Sub Exec(sql As String, ParamArray values() As Object)
+    Friend Shared Sub Exec(sql As String, ParamArray values() As Object)
         Using con As New NpgsqlConnection(Db)
             con.Open()
             Using cmd As New NpgsqlCommand(sql, con)
@@ -28,12 +28,13 @@ Public Class VitalSignsTests
     End Sub
 
     ' Readings of the in-patient at these minutes from now: temperature, pulse, BIS, SBP, DBP, SPO2.
-    Private Shared Sub SeedReading(ipNo As String, minutes As Integer, temp As Decimal, pulse As Integer, bis As Integer, sbp As Integer, dbp As Integer, spo2 As Integer)
-        Exec("INSERT INTO AnaesMachineVitalSigns (IpNo, VitalsReadDate, Temperature, Pulse, Bis, SBP, DBP, SPO2) VALUES ($1, $2, $3, $4, $5, $6, $7, $8)",
-             ipNo, Now.AddMinutes(minutes).AddMilliseconds(-Now.Millisecond), temp, pulse, bis, sbp, dbp, spo2)
+    Friend Shared Sub SeedReading(ipNo As String, minutes As Integer, temp As Decimal, pulse As Integer, bis As Integer, sbp As Integer, dbp As Integer, spo2 As Integer,
+                                  Optional encounterId As Integer = 0)
+        Exec("INSERT INTO AnaesMachineVitalSigns (IpNo, VitalsReadDate, Temperature, Pulse, Bis, SBP, DBP, SPO2, EncounterId) VALUES ($1, $2, $3, $4, $5, $6, $7, $8, $9)",
+             ipNo, Now.AddMinutes(minutes).AddMilliseconds(-Now.Millisecond), temp, pulse, bis, sbp, dbp, spo2, encounterId)
     End Sub
 
-    Private Shared Function NewIpNo() As String
+    Friend Shared Function NewIpNo() As String
         Dim ipNo As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 12)
         Exec("DELETE FROM AnaesMachineVitalSigns WHERE IpNo = $1", ipNo)
         Return ipNo
@@ -56,7 +57,6 @@ Public Class VitalSignsTests
     <Fact>
     Public Sub PageLoad_FillsPrintBannerDatesAndTemperatureLabel()
         Dim ptNo = NewIpNo(), doCode = NewIpNo()
-        Exec("DELETE FROM Patients WHERE PT_NO = $1", ptNo)
         Exec("INSERT INTO Patients (PT_NO, PTC_TITLE, PTC_PTNAME, PTC_SEX, PTD_DOB) VALUES ($1, 'Mrs.', 'JANE DOE', 'F', $2)", ptNo, Now.Date.AddYears(-40).AddDays(1))
         Exec("INSERT INTO Doctors VALUES ($1, 'Dr. Ravi Rao', 'MD', 'Anaesthesia', 'ANAESTHESIOLOGY')", doCode)
         Dim html = Http.GetStringAsync(Site & "?IpNo=X&PT_NO=" & ptNo & "&DoCode=" & doCode).Result

@@ -12,5 +12,12 @@ CREATE TABLE IF NOT EXISTS HospitalSettings (HospitalName varchar, HospitalAddre
 INSERT INTO HospitalSettings SELECT 'General Hospital', 'Main Road', 'C' WHERE NOT EXISTS (SELECT 1 FROM HospitalSettings);
 
 CREATE TABLE IF NOT EXISTS AnaesMachineVitalSigns (
-    IpNo varchar NOT NULL, VitalsReadDate timestamp NOT NULL, SBP int, DBP int, Pulse int, SPO2 int, Temperature numeric(4, 1), Bis int);
+    Id serial PRIMARY KEY, IpNo varchar NOT NULL, VitalsReadDate timestamp NOT NULL, SBP int, DBP int, Pulse int, SPO2 int,
+    Temperature numeric(4, 1), Bis int, EncounterId int);
 CREATE INDEX IF NOT EXISTS AnaesMachineVitalSigns_IpNo ON AnaesMachineVitalSigns (IpNo, VitalsReadDate);
+
+CREATE TABLE IF NOT EXISTS WardRegistrations (
+    Id serial PRIMARY KEY, IpNo varchar NOT NULL UNIQUE, PT_NO varchar, Ward varchar, Bed varchar, DoCode varchar, RegDate timestamp);
+
+CREATE TABLE IF NOT EXISTS AnaesthesiaRecords (
+    Id serial PRIMARY KEY, RegistrationId int NOT NULL REFERENCES WardRegistrations, EncounterId int NOT NULL, OpNo varchar, Shift varchar);

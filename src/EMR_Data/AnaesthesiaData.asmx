@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="AnaesthesiaData.asmx.vb" Class="EMR_Data_AnaesthesiaData" %>
