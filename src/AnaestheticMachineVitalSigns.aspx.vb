@@ -71,7 +71,7 @@ Public Class EMR_AnaestheticMachineVitalSigns
                 End If
                 _FileData = _FileData.Replace("[DOB]", dt)
                 _FileData = _FileData.Replace("[Home]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_LOPHONE").ToString()))
-                _FileData = _FileData.Replace("[Work]", Server.HtmlEncode(dtPatient.Rows(0)("PT_NO")))
+                _FileData = _FileData.Replace("[Work]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_OFPHONE").ToString()))
                 _FileData = _FileData.Replace("[Email]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_EMAIL").ToString()))
                 _FileData = _FileData.Replace("[Mobile]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_MOBILE").ToString()))
                 _FileData = _FileData.Replace("[Occupation]", Server.HtmlEncode(dtPatient.Rows(0)("Occupation").ToString()))
@@ -170,7 +170,7 @@ Public Class EMR_AnaestheticMachineVitalSigns
                     sbTableData.AppendLine("<td>" & dRow("SBP") & "-" & dRow("DBP") & "</td>")
                     sbTableData.AppendLine("<td>" & dRow("Pulse") & "</td>")
                     sbTableData.AppendLine("<td>" & dRow("SPO2") & "</td>")
-                    If dRow("Temperature") = 0 Then
+                    If Not IsDBNull(dRow("Temperature")) AndAlso dRow("Temperature") = 0 Then
                         sbTableData.AppendLine("<td>" & dRow("Temperature") & "<sup>o</sup>C - 0<sup>o</sup>F</td>")
                     Else
                         sbTableData.AppendLine("<td>" & dRow("Temperature") & "<sup>o</sup>C - " & dRow("FarenHeat") & "<sup>o</sup>F</td>")
@@ -186,7 +186,7 @@ Public Class EMR_AnaestheticMachineVitalSigns
             Return sbTableData.ToString()
         Catch ex As Exception
             objGen.AddToLogFile("Method : " + GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + Current.Request.RawUrl, ex, "", "")
-            Return False
+            Return ""
         Finally
         End Try
     End Function

@@ -80,13 +80,15 @@ Public Class VitalSignsTests
         SeedReading(ipNo, -60, 37.5, 90, 40, 130, 85, 95)
         SeedReading(ipNo, -5, 36.6, 72, 45, 120, 80, 98)
         SeedReading(ipNo, -3, 0, 70, 50, 118, 78, 97)
+        Exec("INSERT INTO AnaesMachineVitalSigns (IpNo, VitalsReadDate, SBP, DBP) VALUES ($1, $2, 119, 79)", ipNo, Now.AddMinutes(-1))
         Dim table = Post("PatientVitalSignTable", ipNo)
-        Assert.Equal(3, Count(table, "<tr>"))
+        Assert.Equal(4, Count(table, "<tr>"))
         Assert.DoesNotContain("130-85", table)
         Assert.True(table.IndexOf("120-80") < table.IndexOf("118-78"))
         Assert.Contains(Now.AddMinutes(-5).ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture), table)
         Assert.Contains("<td>36.6<sup>o</sup>C - 97.9<sup>o</sup>F</td>", table)
         Assert.Contains("<td>0.0<sup>o</sup>C - 0<sup>o</sup>F</td>", table)
+        Assert.Contains("<td><sup>o</sup>C - <sup>o</sup>F</td>", table)
     End Sub
 
     <Fact>

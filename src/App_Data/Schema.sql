@@ -4,6 +4,7 @@ CREATE TABLE IF NOT EXISTS Patients (
     PTC_LOADD3 varchar, PTC_LOADD4 varchar, PTC_SEX varchar, PTD_DOB date, PTC_LOPHONE varchar, PTC_EMAIL varchar,
     PTC_MOBILE varchar, Occupation varchar, MarritalStatus varchar, Religion varchar, PTC_Nationality varchar,
     NextOfKin varchar, KinRelation varchar, SourceOfInformation varchar, PTD_DATE date);
+ALTER TABLE Patients ADD COLUMN IF NOT EXISTS PTC_OFPHONE varchar;
 
 CREATE TABLE IF NOT EXISTS Doctors (
     DoCode varchar PRIMARY KEY, DocName varchar, DocQualification varchar, Speciality varchar, DepartmentName varchar);
