@@ -208,9 +208,9 @@ Public Class EMR_AnaestheticMachineVitalSigns
             Dim strTemperature As String
             Dim strPulse As String
             Dim strBis As String
+            Dim strSBP As String
             Dim strDBP As String
-            Dim str3 As String
-            Dim str4 As String
+            Dim strSPO2 As String
             Dim dtReaded As DateTime
             If Not String.IsNullOrEmpty(paramData("FrmDate").Trim()) Then
                 objGen.ConvertToDate(paramData("FrmDate").Trim(), FromDate, "dd/MM/yyyy hh:mm tt")
@@ -235,9 +235,9 @@ Public Class EMR_AnaestheticMachineVitalSigns
                 End If
                 strPulse = "<dataset seriesName='Pulse(/min)' color='CC0000' showValues='0' parentYAxis='S' anchorBorderColor='CC0000' anchorRadius='1' anchorBorderThickness='1'>" 'showValue=1 shows values above data points
                 strBis = "<dataset seriesName='BIS(/min)' color='0099FF' showValues='0' parentYAxis='S' anchorBorderColor='0099FF' anchorRadius='1' anchorBorderThickness='1'>" 'showValue=1 shows values above data points
-                strDBP = "<dataset seriesName='SBP(mmHg)' color='FF33FF' showValues='0' parentYAxis='S' anchorBorderColor='FF33FF' anchorRadius='1' anchorBorderThickness='1'>" 'showValue=1 shows values above data points
-                str3 = "<dataset seriesName='DBP(mmHg)' color='CC9900' showValues='0' parentYAxis='S' anchorBorderColor='CC9900' anchorRadius='1' anchorBorderThickness='1'>" 'showValue=1 shows values above data points
-                str4 = "<dataset seriesName='SPO2(%)' color='999999' showValues='0' parentYAxis='S' anchorBorderColor='999999' anchorRadius='1' anchorBorderThickness='1'>" 'showValue=1 shows values above data points
+                strSBP = "<dataset seriesName='SBP(mmHg)' color='FF33FF' showValues='0' parentYAxis='S' anchorBorderColor='FF33FF' anchorRadius='1' anchorBorderThickness='1'>" 'showValue=1 shows values above data points
+                strDBP = "<dataset seriesName='DBP(mmHg)' color='CC9900' showValues='0' parentYAxis='S' anchorBorderColor='CC9900' anchorRadius='1' anchorBorderThickness='1'>" 'showValue=1 shows values above data points
+                strSPO2 = "<dataset seriesName='SPO2(%)' color='999999' showValues='0' parentYAxis='S' anchorBorderColor='999999' anchorRadius='1' anchorBorderThickness='1'>" 'showValue=1 shows values above data points
                 sbTableData.Append("<categories>")
                 For Each dRow As DataRow In dtVitalSigns.Rows
                     objGenFun.ConvertToDate(dRow("VitalsReadDate"), dtReaded, "dd/MM/yyyy hh:mm:ss tt")
@@ -267,28 +267,28 @@ Public Class EMR_AnaestheticMachineVitalSigns
                         strBis = strBis & "<set value='' /> "
                     End If
                     If Not IsDBNull(dRow("SBP")) Then
-                        strDBP = strDBP & "<set value='" & dRow("SBP") & "' /> "
+                        strSBP = strSBP & "<set value='" & dRow("SBP") & "' /> "
+                    Else
+                        strSBP = strSBP & "<set value='' /> "
+                    End If
+                    If Not IsDBNull(dRow("DBP")) Then
+                        strDBP = strDBP & "<set value='" & dRow("DBP") & "' /> "
                     Else
                         strDBP = strDBP & "<set value='' /> "
                     End If
-                    If Not IsDBNull(dRow("DBP")) Then
-                        str3 = str3 & "<set value='" & dRow("DBP") & "' /> "
-                    Else
-                        str3 = str3 & "<set value='' /> "
-                    End If
                     If Not IsDBNull(dRow("SPO2")) Then
-                        str4 = str4 & "<set value='" & dRow("SPO2") & "' /> "
+                        strSPO2 = strSPO2 & "<set value='" & dRow("SPO2") & "' /> "
                     Else
-                        str4 = str4 & "<set value='' /> "
+                        strSPO2 = strSPO2 & "<set value='' /> "
                     End If
                 Next
                 sbTableData.Append("</categories>")
                 strTemperature = strTemperature + "</dataset>"
                 strPulse = strPulse + "</dataset>"
                 strBis = strBis + "</dataset>"
+                strSBP = strSBP + "</dataset>"
                 strDBP = strDBP + "</dataset>"
-                str3 = str3 + "</dataset>"
-                str4 = str4 + "</dataset>"
+                strSPO2 = strSPO2 + "</dataset>"
 
                 Dim str_animate As String = ""
                 str_animate = "<styles>"
@@ -302,7 +302,7 @@ Public Class EMR_AnaestheticMachineVitalSigns
                 str_animate = str_animate & "<apply toObject='trendlines' styles='MyYScaleAnim' />"
                 str_animate = str_animate & "</application>"
                 str_animate = str_animate & "</styles>"
-                sbTableData.Append(strTemperature + strPulse + strBis + strDBP + str3 + str4 + str_animate + "</chart>")
+                sbTableData.Append(strTemperature + strPulse + strBis + strSBP + strDBP + strSPO2 + str_animate + "</chart>")
             Else
                 sbTableData.Append("")
             End If
