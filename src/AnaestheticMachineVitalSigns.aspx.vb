@@ -114,9 +114,9 @@ Public Class EMR_AnaestheticMachineVitalSigns
                 txtFrmDate.Value = Date.Now.AddMinutes(-10).ToString("dd/MM/yyyy hh:mm tt", System.Globalization.CultureInfo.InvariantCulture)
                 txtToDate.Value = Date.Now.ToString("dd/MM/yyyy hh:mm tt", System.Globalization.CultureInfo.InvariantCulture)
                 hdnRealTimeInterval.Value = 2500
-                Dim strSettingsBLL As New SettingsBLL
+                Dim objSettingsBLL As New SettingsBLL
                 Dim hostSettingsDto As New HospitalSettingsDto
-                hostSettingsDto = strSettingsBLL.GetHospitalSettings()
+                hostSettingsDto = objSettingsBLL.GetHospitalSettings()
                 If hostSettingsDto.DefaultUnitOfTemp = "C" Then
                     hdnTempLabel.Value = "Temperature(C)"
                 Else
@@ -198,11 +198,10 @@ Public Class EMR_AnaestheticMachineVitalSigns
         Dim objIPVitalSignsBLL As New IPVitalSignsBLL
         Dim dtVitalSigns As New DataTable
         Dim objGen As New GenFunction
-        Dim strSettingsBLL As New SettingsBLL
+        Dim objSettingsBLL As New SettingsBLL
         Dim hostSettingsDto As New HospitalSettingsDto
-        Dim objGenFun As New GenFunction
         Try
-            hostSettingsDto = strSettingsBLL.GetHospitalSettings()
+            hostSettingsDto = objSettingsBLL.GetHospitalSettings()
             Dim FromDate As DateTime
             Dim ToDate As DateTime
             Dim strTemperature As String
@@ -240,7 +239,7 @@ Public Class EMR_AnaestheticMachineVitalSigns
                 strSPO2 = "<dataset seriesName='SPO2(%)' color='999999' showValues='0' parentYAxis='S' anchorBorderColor='999999' anchorRadius='1' anchorBorderThickness='1'>" 'showValue=1 shows values above data points
                 sbTableData.Append("<categories>")
                 For Each dRow As DataRow In dtVitalSigns.Rows
-                    objGenFun.ConvertToDate(dRow("VitalsReadDate"), dtReaded, "dd/MM/yyyy hh:mm:ss tt")
+                    objGen.ConvertToDate(dRow("VitalsReadDate"), dtReaded, "dd/MM/yyyy hh:mm:ss tt")
                     sbTableData.Append("<category Label='" & dtReaded & "'   />")
                     If hostSettingsDto.DefaultUnitOfTemp = "C" Then
                         If Not IsDBNull(dRow("Temperature")) Then
@@ -308,7 +307,7 @@ Public Class EMR_AnaestheticMachineVitalSigns
             End If
             Return sbTableData.ToString().Trim()
         Catch ex As Exception
-            objGenFun.AddToLogFile("Method : " + GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + Current.Request.RawUrl, ex, "", "")
+            objGen.AddToLogFile("Method : " + GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + Current.Request.RawUrl, ex, "", "")
             Return ""
         End Try
     End Function
@@ -320,11 +319,11 @@ Public Class EMR_AnaestheticMachineVitalSigns
         Dim dtVitalSigns As New DataTable
         Dim sbTableData As New StringBuilder
         Dim dtReaded As DateTime = Nothing
-        Dim strSettingsBLL As New SettingsBLL
+        Dim objSettingsBLL As New SettingsBLL
         Dim hostSettingsDto As New HospitalSettingsDto
         Try
             dtVitalSigns = objIPVitalSignsBLL.GetVitalSignsAnaestheticMachine(paramData("IpNo"), Nothing, Nothing, True)
-            hostSettingsDto = strSettingsBLL.GetHospitalSettings()
+            hostSettingsDto = objSettingsBLL.GetHospitalSettings()
             If dtVitalSigns.Rows.Count > 0 Then
                 For Each dRow As DataRow In dtVitalSigns.Rows
                     objGen.ConvertToDate(dRow("VitalsReadDate"), dtReaded, "dd/MM/yyyy hh:mm:ss tt")
