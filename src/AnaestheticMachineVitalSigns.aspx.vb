@@ -39,7 +39,7 @@ Public Class EMR_AnaestheticMachineVitalSigns
     Private Function PatientDetails(ByRef _FileData As String) As Boolean
         Dim objPatientBLL As New PatientBLL
         Dim dtPatient As New DataTable
-        Dim dt As String
+        Dim strDOB As String
 
         Dim objCriteria As New Criteria
         Dim objDoctorDto As New DoctorDto
@@ -65,11 +65,11 @@ Public Class EMR_AnaestheticMachineVitalSigns
                 _FileData = _FileData.Replace("[Age]", Server.HtmlEncode(dtPatient.Rows(0)("PtAge").ToString()))
 
                 If IsDBNull(dtPatient.Rows(0)("PTD_DOB")) Then
-                    dt = ""
+                    strDOB = ""
                 Else
-                    dt = CDate(dtPatient.Rows(0)("PTD_DOB")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
+                    strDOB = CDate(dtPatient.Rows(0)("PTD_DOB")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                 End If
-                _FileData = _FileData.Replace("[DOB]", dt)
+                _FileData = _FileData.Replace("[DOB]", strDOB)
                 _FileData = _FileData.Replace("[Home]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_LOPHONE").ToString()))
                 _FileData = _FileData.Replace("[Work]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_OFPHONE").ToString()))
                 _FileData = _FileData.Replace("[Email]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_EMAIL").ToString()))
