@@ -72,22 +72,22 @@
             var Shift = "";
 
             var loader = 0;
-            var result2 = GetAnaesInPatientRecord(IpNo);
+            var anaesRecords = GetAnaesInPatientRecord(IpNo);
 
-            if (result2 != null && result2 instanceof Array && result2.Count == 0) {
+            if (anaesRecords != null && anaesRecords instanceof Array && anaesRecords.Count == 0) {
                 loader++;
 
             } else {
-                AnesthId = result2[0].Id;
-                EncId = result2[0].OpNurseAssessment.EncounterId;
-                OpNo = result2[0].OpNurseAssessment.OpNo;
-                RegId = result2[0].RegistrationId;
-                Shift = result2[0].OpNurseAssessment.Shift;
+                AnesthId = anaesRecords[0].Id;
+                EncId = anaesRecords[0].OpNurseAssessment.EncounterId;
+                OpNo = anaesRecords[0].OpNurseAssessment.OpNo;
+                RegId = anaesRecords[0].RegistrationId;
+                Shift = anaesRecords[0].OpNurseAssessment.Shift;
 
                 var ioarr = GetIntraoperativeAnaestheticMachineFlowsheetList(RegId, EncId);
                 if (ioarr instanceof Array) {
                     var io = ioarr[ioarr.Count - 1];
-                    ioId = io?.Id;
+                    iIoId = io?.Id;
                     AnaestheticmachineArr = ioarr;
                     if (AnaestheticmachineArr.Count == 0) {
                         AnaestheticmachineArr = new Array();
@@ -97,14 +97,14 @@
 
             var xml = LoadXMLDoc("../xmlStore/AnaestheticMachineVitalSign.xml");
             if (xml != null) {
-                var temp1 = null;
+                var temperature = null;
                 RealTimeInterval = xml.getElementsByTagName("RealtimeInterval")[0];
                 if (RealTimeInterval != null) {
                     $("#hdnRealTimeInterval").val(RealTimeInterval.attributes.getNamedItem("Interval").nodeValue);
                 }
-                temp1 = xml.getElementsByTagName("Temperature")[0];
-                if (temp1 != null) {
-                    $("#hdnTempLabel").val(temp1.childNodes[0] != undefined ? temp1.childNodes[0].nodeValue : "");
+                temperature = xml.getElementsByTagName("Temperature")[0];
+                if (temperature != null) {
+                    $("#hdnTempLabel").val(temperature.childNodes[0] != undefined ? temperature.childNodes[0].nodeValue : "");
                 }
 
 
